@@ -114,8 +114,8 @@ Public Class Connect
     End Sub
 
     ''' <summary>
-    ''' Dispatches a parsed marker command. The only handled value of the "cmd" key is
-    ''' ShowConvertLog, and its form is kept in mLogForm so that the convert button can detect it.
+    ''' Dispatches a parsed marker command by the value of its "cmd" key: ShowConvertLog, whose form
+    ''' is kept in mLogForm so that the convert button can detect it, EditShapeMap and VersionInfo.
     ''' </summary>
     Private Sub execCommand(ByVal addinCmd As ResolutionAddinCommand)
         Dim app As Visio.Application = mVisApplication
@@ -133,6 +133,10 @@ Public Class Connect
 
         If cmd = "ShowConvertLog" Then
             Me.mLogForm = c.ShowConvertLog
+        ElseIf cmd = Constants.CMD.EditShapeMap Then
+            c.EditShapeMap()
+        ElseIf cmd = Constants.CMD.VersionInfo Then
+            c.VersionInfo()
         End If
     End Sub
 

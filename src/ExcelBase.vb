@@ -259,7 +259,7 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
     ''' </summary>
     Protected Sub NAR(ByRef o As Object)
         Try
-            If o IsNot Nothing Then Marshal.ReleaseComObject(o)
+            If o IsNot Nothing AndAlso Marshal.IsComObject(o) Then Marshal.ReleaseComObject(o)
         Finally
             o = Nothing
         End Try

@@ -791,7 +791,7 @@ Convert:
                     ' shapes at the end.
                     waitingForm.ProgressBar1.Value += 1
                     waitingForm.Refresh()
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     If waitingForm.Cancel Then
                         Return Nothing
                     End If
@@ -903,7 +903,7 @@ Convert:
 
                     waitingForm.ProgressBar1.Value += 1
                     waitingForm.Refresh()
-                    Application.DoEvents()
+                    System.Windows.Forms.Application.DoEvents()
                     If waitingForm.Cancel Then
                         Return Nothing
                     End If
@@ -1802,7 +1802,7 @@ Finish:
     ''' <param name="app">Visioアプリケーション</param>
     ''' <returns>作成したShapeMap</returns>
     ''' <remarks></remarks>
-    Public Function GetShapeMap(ByVal app As Microsoft.Office.Interop.Visio.Application) As ShapeMap Implements IFileEditor.GetShapeMap
+    Public Function GetShapeMap(ByVal app As Microsoft.Office.Interop.Visio.Application) As ShapeMap
 
         ' Builds the shape mapping from the third worksheet of the open workbook. Each row from 17
         ' to 141 becomes one ShapeMapItem. Rows that name a stencil file also get the master's

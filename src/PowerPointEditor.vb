@@ -169,7 +169,7 @@ Friend MustInherit Class PowerPointBase
 
     Protected Sub NAR(ByRef o As Object)
         Try
-            If Not o Is Nothing Then
+            If o IsNot Nothing AndAlso Marshal.IsComObject(o) Then
                 Marshal.ReleaseComObject(o)
             End If
         Finally

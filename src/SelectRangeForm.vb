@@ -123,7 +123,7 @@ Friend Class SelectRangeForm
             Next
         End If
         dlg.Filter = filter
-        If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
+        If dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
             ' Only an OK result changes the path, and that assignment triggers TextChanged, which
             ' re-reads the range names.
             Me.txtPath.Text = dlg.FileName
@@ -151,10 +151,10 @@ Friend Class SelectRangeForm
         ' active document, and Cancel returns before any setting is saved or the form is disabled.
         If mApp.ActivePage.Shapes.Count > 0 Then
             Select Case MessageBox.Show(My.Resources.SelectRangeForm_convert_ConfirmMsg, My.Resources.SelectRangeForm_convert_MsgTitle, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
-                Case Windows.Forms.DialogResult.Yes
-                Case Windows.Forms.DialogResult.No
+                Case System.Windows.Forms.DialogResult.Yes
+                Case System.Windows.Forms.DialogResult.No
                     mApp.ActiveDocument.Pages.Add()
-                Case Windows.Forms.DialogResult.Cancel
+                Case System.Windows.Forms.DialogResult.Cancel
                     Return
             End Select
         End If
@@ -181,11 +181,11 @@ Friend Class SelectRangeForm
         ' The conversion result is kept in _Globals.ConvertLogs for code outside this form to
         ' read.
         _Globals.ConvertLogs = controller.Convert(info, mode)
-        Me.DialogResult = Windows.Forms.DialogResult.OK
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
 

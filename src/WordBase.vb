@@ -244,7 +244,7 @@ Friend MustInherit Class WordBase
     ''' --------------------------------------------------
     Protected Sub NAR(ByRef o As Object)
         Try
-            If o IsNot Nothing Then
+            If o IsNot Nothing AndAlso Marshal.IsComObject(o) Then
                 ' This drops the wrapper's COM reference count once.
                 Marshal.ReleaseComObject(o)
             End If

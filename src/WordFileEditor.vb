@@ -1309,7 +1309,7 @@ Partial Class WordFileEditor
 
     End Sub
 
-    Public Sub CopyTextForCanvas(ByVal objShapes As Object, ByVal data As AutoShapeData, ByVal parentData As AutoShapeData) Implements IFileEditor.CopyTextForCanvas
+    Public Sub CopyTextForCanvas(ByVal objShapes As Object, ByVal data As AutoShapeData, ByVal parentData As AutoShapeData)
         Dim wdCanvasShapes As Object = Nothing
         Try
             ' The text shape is looked up among the parent's CanvasItems. When the parent has
@@ -1343,7 +1343,7 @@ Partial Class WordFileEditor
         Return wdGroupItems
     End Function
 
-    Public Sub CopyTextForGroup(ByVal objShapes As Object, ByVal data As AutoShapeData, ByVal parentData As AutoShapeData) Implements IFileEditor.CopyTextForGroup
+    Public Sub CopyTextForGroup(ByVal objShapes As Object, ByVal data As AutoShapeData, ByVal parentData As AutoShapeData)
         Dim wdGroupShapes As Object = Nothing
         Try
             ' This uses the same fallback as CopyTextForCanvas, but through the parent's
