@@ -178,12 +178,6 @@ Namespace OfficeModel
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(Index As Integer) As Shape
-            Get
-                Return List(Index - 1)
-            End Get
-        End Property
-
         Public ReadOnly Property Name As String
             Get
                 Return List(0).Name
