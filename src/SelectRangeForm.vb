@@ -159,8 +159,8 @@ Friend Class SelectRangeForm
             End Select
         End If
 
-        ' Blocks further clicks while the conversion runs; the form closes at the end instead of
-        ' re-enabling.
+        ' Blocks further clicks while the conversion runs; the form is enabled again only to be
+        ' closed at the end (Mono ignores Close on a disabled form).
         Me.Enabled = False
 
         Dim info As ConvertRange
@@ -182,6 +182,7 @@ Friend Class SelectRangeForm
         ' read.
         _Globals.ConvertLogs = controller.Convert(info, mode)
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
+        Me.Enabled = True
         Me.Close()
     End Sub
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
