@@ -11,7 +11,7 @@ Public Module ExcelFixture
     Private Const NsMain As String = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
     Private Const NsR As String = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
 
-    ''' <summary>The sheet's shapes as (name, left, top, width, height) in points, in Z-order.</summary>
+    ''' <summary>The sheet's shapes as (name, left, top, width, height) in points, in Z-order; drawing id = index + 2.</summary>
     Public ReadOnly Boxes As (Name As String, Left As Double, Top As Double, Width As Double, Height As Double)() = {
         ("Flowchart: Terminator 1", 100, 30, 120, 40), ("Flowchart: Process 2", 100, 110, 120, 50),
         ("Flowchart: Decision 3", 100, 200, 120, 70), ("5-Point Star 4", 300, 205, 60, 60),
@@ -52,16 +52,11 @@ Public Module ExcelFixture
         Return d.Append("</xdr:wsDr>").ToString()
     End Function
 
-    ''' <summary>A twoCellAnchor around shape id's box (default cells: 48 pt by 15 pt).</summary>
+    ''' <summary>An absoluteAnchor around shape id's box.</summary>
     Private Function Anchor(id As Integer, shape As String) As String
         Dim b = Boxes(id - 2)
-        Return "<xdr:twoCellAnchor>" & Marker("from", b.Left, b.Top) & Marker("to", b.Left + b.Width, b.Top + b.Height) & shape & "<xdr:clientData/></xdr:twoCellAnchor>"
-    End Function
-
-    Private Function Marker(name As String, x As Double, y As Double) As String
-        Dim col = System.Math.Floor(x / 48), row = System.Math.Floor(y / 15)
-        Return String.Format("<xdr:{0}><xdr:col>{1}</xdr:col><xdr:colOff>{2}</xdr:colOff><xdr:row>{3}</xdr:row><xdr:rowOff>{4}</xdr:rowOff></xdr:{0}>",
-                             name, col, Emu(x - col * 48), row, Emu(y - row * 15))
+        Return String.Format("<xdr:absoluteAnchor><xdr:pos x=""{0}"" y=""{1}""/><xdr:ext cx=""{2}"" cy=""{3}""/>{4}<xdr:clientData/></xdr:absoluteAnchor>",
+                             Emu(b.Left), Emu(b.Top), Emu(b.Width), Emu(b.Height), shape)
     End Function
 
     Private Function Emu(points As Double) As Long
@@ -77,8 +72,7 @@ Public Module ExcelFixture
     Private Function AutoShape(id As Integer, prst As String, paragraphs As String) As String
         Return Anchor(id, "<xdr:sp macro="""" textlink=""""><xdr:nvSpPr><xdr:cNvPr id=""" & id & """ name=""" & Boxes(id - 2).Name & """/><xdr:cNvSpPr/></xdr:nvSpPr>" &
             "<xdr:spPr>" & Xfrm(id, prst) & "</xdr:spPr>" &
-            "<xdr:style><a:lnRef idx=""2""><a:schemeClr val=""accent1""><a:shade val=""50000""/></a:schemeClr></a:lnRef><a:fillRef idx=""1""><a:schemeClr val=""accent1""/></a:fillRef>" &
-            "<a:effectRef idx=""0""><a:schemeClr val=""accent1""/></a:effectRef><a:fontRef idx=""minor""><a:schemeClr val=""lt1""/></a:fontRef></xdr:style>" &
+            "<xdr:style><a:lnRef idx=""2""><a:schemeClr val=""accent1""><a:shade val=""50000""/></a:schemeClr></a:lnRef><a:fillRef idx=""1""><a:schemeClr val=""accent1""/></a:fillRef></xdr:style>" &
             "<xdr:txBody><a:bodyPr vertOverflow=""clip"" rtlCol=""0"" anchor=""ctr""/><a:lstStyle/>" &
             If(paragraphs = "", "<a:p><a:pPr algn=""ctr""/><a:endParaRPr lang=""en-US"" sz=""1100""/></a:p>", paragraphs) & "</xdr:txBody></xdr:sp>")
     End Function
@@ -96,8 +90,7 @@ Public Module ExcelFixture
         Return Anchor(id, "<xdr:cxnSp macro=""""><xdr:nvCxnSpPr><xdr:cNvPr id=""" & id & """ name=""" & Boxes(id - 2).Name & """/><xdr:cNvCxnSpPr>" &
             "<a:stCxn id=""" & fromId & """ idx=""" & fromSite & """/><a:endCxn id=""" & toId & """ idx=""" & toSite & """/></xdr:cNvCxnSpPr></xdr:nvCxnSpPr>" &
             "<xdr:spPr>" & Xfrm(id, prst) & "<a:ln><a:tailEnd type=""triangle""/></a:ln></xdr:spPr>" &
-            "<xdr:style><a:lnRef idx=""1""><a:schemeClr val=""accent1""/></a:lnRef><a:fillRef idx=""0""><a:schemeClr val=""accent1""/></a:fillRef>" &
-            "<a:effectRef idx=""0""><a:schemeClr val=""accent1""/></a:effectRef><a:fontRef idx=""minor""><a:schemeClr val=""tx1""/></a:fontRef></xdr:style></xdr:cxnSp>")
+            "<xdr:style><a:lnRef idx=""1""><a:schemeClr val=""accent1""/></a:lnRef><a:fillRef idx=""0""><a:schemeClr val=""accent1""/></a:fillRef></xdr:style></xdr:cxnSp>")
     End Function
 
 End Module

@@ -44,6 +44,9 @@ Namespace Global.Microsoft.Office.Interop.Visio
             AddCell("Angle", "0 deg")
             AddCell("FlipX", "FALSE")
             AddCell("FlipY", "FALSE")
+            ' The Normal style's solid line and solid fill.
+            AddCell("LinePattern", "1")
+            AddCell("FillPattern", "1")
             If oneD Then
                 For Each n In New String() {"BeginX", "BeginY", "EndX", "EndY"}
                     AddCell(n, "0")
@@ -139,7 +142,7 @@ Namespace Global.Microsoft.Office.Interop.Visio
             Get
                 Dim c As Cell = Nothing
                 If mCells.TryGetValue(localeSpecificCellName, c) Then Return c
-                If localeSpecificCellName.StartsWith("Begin", StringComparison.OrdinalIgnoreCase) OrElse localeSpecificCellName.StartsWith("End", StringComparison.OrdinalIgnoreCase) OrElse
+                If New String() {"BeginX", "BeginY", "EndX", "EndY"}.Contains(localeSpecificCellName, StringComparer.OrdinalIgnoreCase) OrElse
                         localeSpecificCellName.StartsWith("User.", StringComparison.OrdinalIgnoreCase) OrElse localeSpecificCellName.StartsWith("Prop.", StringComparison.OrdinalIgnoreCase) Then
                     Throw New COMException("Unexpected end of file. (no cell " & localeSpecificCellName & " in " & mName & ")")
                 End If
