@@ -270,7 +270,8 @@ Namespace OfficeModel
             fill.Transparency = 1 - alpha
         End Sub
 
-        Private Sub ReadText(body As TextBody, txBody As OpenXmlElement, fontRef As OpenXmlElement)
+        ''' <summary>Reads txBody's a:bodyPr and a:p paragraphs (the stand-in Word passes a wps:wsp for its a:bodyPr alone).</summary>
+        Friend Sub ReadText(body As TextBody, txBody As OpenXmlElement, fontRef As OpenXmlElement)
             If txBody Is Nothing Then Return
             Dim base As New FontInfo With {.Name = mMinorFont, .NameFarEast = mMinorFont, .Size = DefaultFontSize, .Color = System.Math.Max(0, ColorIn(fontRef))}
             Dim pr = Kid(txBody, "bodyPr")

@@ -41,7 +41,7 @@ Namespace OfficeModel
 
         Public ReadOnly Property GroupItems As Shapes
             Get
-                If Items Is Nothing Then Throw New COMException("This member can only be accessed for a group.")
+                If Items Is Nothing OrElse Type = 20 Then Throw New COMException("This member can only be accessed for a group.")
                 Return Items
             End Get
         End Property

@@ -1,0 +1,112 @@
+' Stand-in: the Word application that the add-in drives late-bound through CreateObject("Word.Application"):
+' Application, Documents, the document window with its view and pane, and 1-based collections.
+Imports System.Runtime.InteropServices
+Imports HostStandIns.OfficeModel
+
+Namespace Word
+
+    <ProgId("Word.Application")>
+    Public Class Application
+        Public Property Visible As Boolean
+        Public ReadOnly Property Version As String = "14.0"
+        Public ReadOnly Property Documents As Documents
+        ''' <summary>The shapes selected last in any document.</summary>
+        Public ReadOnly Property Selection As New ShapeSelection
+        ''' <summary>No global templates are loaded.</summary>
+        Public ReadOnly Property Templates As Object() = {}
+
+        Public Sub New()
+            Documents = New Documents(Me)
+        End Sub
+
+        Public Sub Quit()
+            Documents.List.Clear()
+        End Sub
+    End Class
+
+    Public Class Documents
+        Friend ReadOnly List As New List(Of Document)
+        Private ReadOnly mApp As Application
+
+        Friend Sub New(app As Application)
+            mApp = app
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return List.Count
+            End Get
+        End Property
+
+        ''' <summary>A new document: blank, or holding the pages and shapes of the .docx named by Template.</summary>
+        Public Function Add(Optional Template As Object = Nothing) As Document
+            Dim doc As New Document(mApp, Me)
+            If Template IsNot Nothing Then doc.Load(CStr(Template))
+            List.Add(doc)
+            Return doc
+        End Function
+    End Class
+
+    Public Class Window
+        Private ReadOnly mApp As Application
+        Public ReadOnly Property View As New View
+        Public ReadOnly Property Panes As Items(Of Pane)
+
+        Friend Sub New(app As Application, doc As Document)
+            mApp = app
+            Panes = New Items(Of Pane)({New Pane(doc)})
+        End Sub
+
+        Public ReadOnly Property Selection As ShapeSelection
+            Get
+                Return mApp.Selection
+            End Get
+        End Property
+    End Class
+
+    Public Class View
+        Public Property Type As Integer = 3
+        Public Property DisplayPageBoundaries As Boolean
+    End Class
+
+    Public Class Pane
+        Private ReadOnly mDoc As Document
+
+        Friend Sub New(doc As Document)
+            mDoc = doc
+        End Sub
+
+        ''' <summary>The document's pages as they stand now.</summary>
+        Public ReadOnly Property Pages As Items(Of Page)
+            Get
+                Return New Items(Of Page)(Enumerable.Range(1, mDoc.PageCount).Select(Function(n) New Page(mDoc, n)))
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A fixed 1-based collection.</summary>
+    Public Class Items(Of T) : Implements IEnumerable
+        Private ReadOnly mList As List(Of T)
+
+        Friend Sub New(items As IEnumerable(Of T))
+            mList = items.ToList()
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return mList.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(Index As Integer) As T
+            Get
+                Return mList(Index - 1)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mList.GetEnumerator()
+        End Function
+    End Class
+
+End Namespace
