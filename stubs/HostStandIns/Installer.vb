@@ -10,7 +10,7 @@ Public Module StandInInstallation
         End Get
     End Property
 
-    ''' <summary>Writes the keys the add-in's install probes read (Registry.LocalMachine; under Mono a file tree).</summary>
+    ''' <summary>Writes the keys the add-in's install probes read (Registry.LocalMachine; under Mono a file tree) and the stencils' .vss twins.</summary>
     Public Sub Install()
         For Each app In New String() {"Excel", "Word", "PowerPoint"}
             Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Office\14.0\" & app & "\InstallRoot")
@@ -23,6 +23,11 @@ Public Module StandInInstallation
         Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\visio.exe")
             key.SetValue("Path", Folder)
         End Using
+        ' Where file names are case-sensitive, a "*.vss" scan would miss Visio's *.VSS names: give each a .vss twin.
+        For Each vss In IO.Directory.GetFiles(Folder & "1041", "*.VSS")
+            Dim twin = IO.Path.ChangeExtension(vss, ".vss")
+            If Not IO.File.Exists(twin) OrElse IO.File.GetLastWriteTimeUtc(twin) < IO.File.GetLastWriteTimeUtc(vss) Then IO.File.Copy(vss, twin, True)
+        Next
     End Sub
 
 End Module
