@@ -86,6 +86,8 @@ Public Class ExcelConversionTests
     ''' answers OK to the message that follows. Mono's file dialog opens in the folder it used last, not the current one.
     ''' </summary>
     Private Shared Sub SaveThrough(action As Action, folder As String)
+        ' Mono's file dialog reopens the folder it was last in, and hangs when that folder is gone.
+        File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "mwf_config"))
         Dim timer As New Timer With {.Interval = 50}
         Dim saved As Form = Nothing
         AddHandler timer.Tick, Sub()

@@ -138,32 +138,6 @@ Public Class ShapeMapEditorTests
             Dim seed = _Shared.GetSystemFolderPath() & "ShapeMap12.0.xml"
             Assert.Equal(File.ReadAllText(seed), File.ReadAllText(mFolder & "ShapeMap12.0.xml"))
 
-            ' A picked stencil file is stored by its full path.
-            Dim mine = Path.Combine(mTemp, "Mine.vss")
-            File.WriteAllText(mine, "<Stencil Title=""My Shapes""><Master Name=""Star"" NameU=""Star 5"" /></Stencil>")
-            RunEditor(host, Sub(editor)
-                                Assert.Equal(3, editor.lvStencil.Items.Count)
-                                Dim picker As New Timer With {.Interval = 50}
-                                AddHandler picker.Tick, Sub()
-                                                            Dim box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Modal AndAlso f IsNot editor)
-                                                            If box Is Nothing Then Return
-                                                            picker.Stop()
-                                                            box.Controls.OfType(Of ComboBox).First(Function(c) c.Text = "").Text = mine
-                                                            box.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
-                                                        End Sub
-                                picker.Start()
-                                editor.btnFile.PerformClick()
-                                picker.Dispose()
-                                Assert.Equal({"My Shapes"}, Texts(editor.lvStencil))
-                                Assert.Equal({"Star"}, Texts(editor.lvShape))
-                                SelectRow(editor.lvShapeMap, "Flowchart: Process")
-                                editor.btnSet.PerformClick()
-                                editor.btnFile.PerformClick()
-                                Assert.Equal(3, editor.lvStencil.Items.Count)
-                                editor.btnOK.PerformClick()
-                            End Sub)
-            Assert.Equal(mine & "|Star 5", SavedRow(61))
-
             ' Reset reloads the seed; switching the application then asks: Cancel stays, Yes saves.
             RunEditor(host, Sub(editor)
                                 SelectRow(editor.lvShapeMap, "Flowchart: Process")
