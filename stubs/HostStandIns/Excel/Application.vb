@@ -17,29 +17,23 @@ Namespace Excel
         End Sub
 
         Public Sub Quit()
-            Workbooks.List.Clear()
+            Workbooks.mItems.Clear()
         End Sub
     End Class
 
     Public Class Workbooks
-        Friend ReadOnly List As New List(Of Workbook)
+        Inherits Global.HostStandIns.ItemList(Of Workbook)
         Private ReadOnly mApp As Application
 
         Friend Sub New(app As Application)
             mApp = app
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
         ''' <summary>A new workbook holding one empty sheet, Sheet1.</summary>
         Public Function Add() As Workbook
             Dim book As New Workbook(mApp, Me)
-            book.Sheets.List.Add(New Worksheet(mApp, "Sheet1"))
-            List.Add(book)
+            book.Sheets.AddItem(New Worksheet(mApp, "Sheet1"))
+            AddItem(book)
             Return book
         End Function
 
@@ -47,7 +41,7 @@ Namespace Excel
         Public Function Open(Filename As String, Optional UpdateLinks As Object = Nothing) As Workbook
             Dim book As New Workbook(mApp, Me)
             book.Load(Filename)
-            List.Add(book)
+            AddItem(book)
             Return book
         End Function
     End Class

@@ -37,7 +37,7 @@ Namespace Excel
 
         ''' <summary>Closes without saving; the workbook leaves Workbooks.</summary>
         Public Sub Close(Optional SaveChanges As Object = Nothing)
-            mBooks.List.Remove(Me)
+            mBooks.RemoveItem(Me)
         End Sub
 
         Friend Sub Load(path As String)
@@ -50,7 +50,7 @@ Namespace Excel
                     If part Is Nothing Then Continue For
                     Dim sheet As New Worksheet(mApp, entry.Name.Value)
                     sheet.Load(part, reader, strings)
-                    Sheets.List.Add(sheet)
+                    Sheets.AddItem(sheet)
                 Next
             End Using
         End Sub
@@ -58,18 +58,12 @@ Namespace Excel
 
     ''' <summary>The workbook's worksheets, by 1-based index or by name.</summary>
     Public Class Sheets
-        Friend ReadOnly List As New List(Of Worksheet)
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
+        Inherits Global.HostStandIns.ItemList(Of Worksheet)
 
         Default Public ReadOnly Property Item(Index As Object) As Worksheet
             Get
-                If Not TypeOf Index Is String Then Return List(CInt(Index) - 1)
-                Dim found = List.FirstOrDefault(Function(s) String.Equals(s.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
+                If Not TypeOf Index Is String Then Return mItems(CInt(Index) - 1)
+                Dim found = mItems.FirstOrDefault(Function(s) String.Equals(s.Name, CStr(Index), StringComparison.OrdinalIgnoreCase))
                 If found Is Nothing Then Throw New COMException("Subscript out of range")
                 Return found
             End Get
@@ -77,17 +71,15 @@ Namespace Excel
     End Class
 
     Public Class Windows
-        Private ReadOnly mList As New List(Of Window) From {New Window}
+        Inherits Global.HostStandIns.ItemList(Of Window)
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return mList.Count
-            End Get
-        End Property
+        Friend Sub New()
+            AddItem(New Window)
+        End Sub
 
         Default Public ReadOnly Property Item(Index As Object) As Window
             Get
-                Return mList(CInt(Index) - 1)
+                Return mItems(CInt(Index) - 1)
             End Get
         End Property
     End Class

@@ -99,7 +99,7 @@ Namespace Excel
                 For Each el In anchor.ChildElements.Select(Function(e) DrawingReader.ShapeElement(e)).Where(Function(e) e IsNot Nothing)
                     Dim s = reader.ReadShape(el, Shapes)
                     If s.Width = 0 AndAlso s.Height = 0 Then PlaceByAnchor(s, anchor)
-                    Shapes.List.Add(s)
+                    Shapes.AddItem(s)
                 Next
             Next
             DrawingReader.Finish(Shapes)

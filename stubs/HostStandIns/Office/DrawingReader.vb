@@ -160,13 +160,13 @@ Namespace OfficeModel
                     s.Type = 6
                     s.Items = New Shapes(owner.Host)
                     For Each c In el.ChildElements.Select(Function(e) ShapeElement(e)).Where(Function(e) e IsNot Nothing)
-                        s.Items.List.Add(ReadShape(c, s.Items))
+                        s.Items.AddItem(ReadShape(c, s.Items))
                     Next
                     ' Members are placed in the group's child space (chOff/chExt); map them to the outer space.
                     Dim chOff = Kid(xfrm, "chOff"), chExt = Kid(xfrm, "chExt")
                     Dim sx = If(Num(Attr(chExt, "cx")) = 0, 1, s.Width / Emu(Attr(chExt, "cx")))
                     Dim sy = If(Num(Attr(chExt, "cy")) = 0, 1, s.Height / Emu(Attr(chExt, "cy")))
-                    For Each c In s.Items.List
+                    For Each c In s.Items.mItems
                         Place(c, s.Left - Emu(Attr(chOff, "x")) * sx, s.Top - Emu(Attr(chOff, "y")) * sy, sx, sy)
                     Next
                     Return s
@@ -207,7 +207,7 @@ Namespace OfficeModel
             s.Left = ox + s.Left * sx : s.Top = oy + s.Top * sy
             s.Width *= sx : s.Height *= sy
             If s.Items IsNot Nothing Then
-                For Each c In s.Items.List
+                For Each c In s.Items.mItems
                     Place(c, ox, oy, sx, sy)
                 Next
             End If
@@ -226,7 +226,7 @@ Namespace OfficeModel
         End Sub
 
         Private Shared Sub Collect(shapes As Shapes, all As List(Of Shape))
-            For Each s In shapes.List
+            For Each s In shapes.mItems
                 all.Add(s)
                 If s.Items IsNot Nothing Then Collect(s.Items, all)
             Next

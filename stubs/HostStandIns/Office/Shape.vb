@@ -68,7 +68,7 @@ Namespace OfficeModel
         End Sub
 
         Public Sub Delete()
-            Owner.List.Remove(Me)
+            Owner.RemoveItem(Me)
             Owner.Host.Selection.Items.Remove(Me)
         End Sub
 
@@ -79,8 +79,8 @@ Namespace OfficeModel
     End Class
 
     ''' <summary>A sheet's, page's or slide's shapes in Z-order (1-based); also a group's GroupItems.</summary>
-    Partial Public Class Shapes : Implements IEnumerable
-        Friend ReadOnly List As New List(Of Shape)
+    Partial Public Class Shapes
+        Inherits ItemList(Of Shape)
         Friend ReadOnly Host As IShapeHost
         ''' <summary>Next free drawing id; new shapes are numbered from it and never reuse one.</summary>
         Friend NextID As Integer = 1
@@ -88,12 +88,6 @@ Namespace OfficeModel
         Friend Sub New(host As IShapeHost)
             Me.Host = host
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
 
         ''' <summary>A 1-based index, or a name (group members are searched too).</summary>
         Default Public ReadOnly Property Item(Index As Object) As Shape
@@ -103,12 +97,12 @@ Namespace OfficeModel
                     If found Is Nothing Then Throw New ArgumentException("The item with the specified name wasn't found.")
                     Return found
                 End If
-                Return List(CInt(Index) - 1)
+                Return mItems(CInt(Index) - 1)
             End Get
         End Property
 
         Friend Function Find(name As String) As Shape
-            For Each s In List
+            For Each s In mItems
                 If s.Name = name Then Return s
                 If s.Items IsNot Nothing Then
                     Dim inner = s.Items.Find(name)
@@ -145,7 +139,7 @@ Namespace OfficeModel
         Private Function Append(baseName As String) As Shape
             Dim s As New Shape(Me) With {.ID = NextID, .Name = baseName & " " & NextID}
             NextID += 1
-            List.Add(s)
+            AddItem(s)
             Return s
         End Function
 
@@ -158,52 +152,38 @@ Namespace OfficeModel
             Next
             Return New ShapeRange(picked)
         End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.ToArray().GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>A fixed set of shapes taken from a Shapes collection.</summary>
-    Partial Public Class ShapeRange : Implements IEnumerable
-        Friend ReadOnly List As List(Of Shape)
+    Partial Public Class ShapeRange
+        Inherits ItemList(Of Shape)
 
         Friend Sub New(shapes As List(Of Shape))
-            List = shapes
+            mItems.AddRange(shapes)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
 
         Public ReadOnly Property Name As String
             Get
-                Return List(0).Name
+                Return mItems(0).Name
             End Get
         End Property
 
         Public ReadOnly Property TextFrame2 As TextFrame2
             Get
-                Return List(0).TextFrame2
+                Return mItems(0).TextFrame2
             End Get
         End Property
 
         ''' <summary>Throws when a member cannot be selected (hidden, or a comment).</summary>
         Public Sub [Select](Optional Replace As Object = Nothing)
-            If List.Count > 0 Then List(0).Owner.Host.Selection.Take(List, Replace Is Nothing OrElse CBool(Replace))
+            If Count > 0 Then mItems(0).Owner.Host.Selection.Take(mItems, Replace Is Nothing OrElse CBool(Replace))
         End Sub
 
         Public Sub Delete()
-            For Each s In List
+            For Each s In mItems
                 s.Delete()
             Next
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return List.GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>The shapes selected last; a host's own Selection class adds its members to this.</summary>

@@ -23,38 +23,32 @@ Namespace PowerPoint
                 For Each id In part.Presentation.SlideIdList.Elements(Of P.SlideId)()
                     Dim slide As New Slide(Me)
                     slide.Load(CType(part.GetPartById(id.RelationshipId.Value), SlidePart), reader)
-                    Slides.List.Add(slide)
+                    Slides.AddItem(slide)
                 Next
             End Using
         End Sub
     End Class
 
     Public Class Slides
-        Friend ReadOnly List As New List(Of Slide)
+        Inherits Global.HostStandIns.ItemList(Of Slide)
         Private ReadOnly mPresentation As Presentation
 
         Friend Sub New(presentation As Presentation)
             mPresentation = presentation
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
         ''' <summary>1-based; throws for a number outside the slides.</summary>
         Default Public ReadOnly Property Item(Index As Integer) As Slide
             Get
-                If Index < 1 OrElse Index > List.Count Then Throw New COMException(String.Format("Slides.Item : Integer out of range. {0} is not in the valid range of 1 to {1}.", Index, List.Count))
-                Return List(Index - 1)
+                If Index < 1 OrElse Index > Count Then Throw New COMException(String.Format("Slides.Item : Integer out of range. {0} is not in the valid range of 1 to {1}.", Index, Count))
+                Return mItems(Index - 1)
             End Get
         End Property
 
         ''' <summary>A new slide with no shapes at Index; Layout (12, blank, from the add-in) adds no placeholders.</summary>
         Public Function Add(Index As Integer, Layout As Integer) As Slide
             Dim slide As New Slide(mPresentation)
-            List.Insert(Index - 1, slide)
+            mItems.Insert(Index - 1, slide)
             Return slide
         End Function
     End Class
@@ -91,7 +85,7 @@ Namespace PowerPoint
                 Dim s = reader.ReadShape(el, Shapes)
                 Dim ph = Kid(Kid(el.FirstChild, "nvPr"), "ph")
                 If ph IsNot Nothing Then ReadPlaceholder(s, el, ph, inherited)
-                Shapes.List.Add(s)
+                Shapes.AddItem(s)
             Next
             DrawingReader.Finish(Shapes)
         End Sub

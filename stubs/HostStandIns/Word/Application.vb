@@ -20,29 +20,23 @@ Namespace Word
         End Sub
 
         Public Sub Quit()
-            Documents.List.Clear()
+            Documents.mItems.Clear()
         End Sub
     End Class
 
     Public Class Documents
-        Friend ReadOnly List As New List(Of Document)
+        Inherits Global.HostStandIns.ItemList(Of Document)
         Private ReadOnly mApp As Application
 
         Friend Sub New(app As Application)
             mApp = app
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return List.Count
-            End Get
-        End Property
-
         ''' <summary>A new document: blank, or holding the pages and shapes of the .docx named by Template.</summary>
         Public Function Add(Optional Template As Object = Nothing) As Document
             Dim doc As New Document(mApp, Me)
             If Template IsNot Nothing Then doc.Load(CStr(Template))
-            List.Add(doc)
+            AddItem(doc)
             Return doc
         End Function
     End Class
@@ -85,28 +79,18 @@ Namespace Word
     End Class
 
     ''' <summary>A fixed 1-based collection.</summary>
-    Public Class Items(Of T) : Implements IEnumerable
-        Private ReadOnly mList As List(Of T)
+    Public Class Items(Of T)
+        Inherits Global.HostStandIns.ItemList(Of T)
 
         Friend Sub New(items As IEnumerable(Of T))
-            mList = items.ToList()
+            mItems.AddRange(items)
         End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return mList.Count
-            End Get
-        End Property
 
         Default Public ReadOnly Property Item(Index As Integer) As T
             Get
-                Return mList(Index - 1)
+                Return mItems(Index - 1)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mList.GetEnumerator()
-        End Function
     End Class
 
 End Namespace

@@ -31,7 +31,7 @@ Namespace Word
 
         ''' <summary>Closes without saving; the document leaves Documents.</summary>
         Public Sub Close(Optional SaveChanges As Object = Nothing)
-            mDocs.List.Remove(Me)
+            mDocs.RemoveItem(Me)
         End Sub
 
         Private ReadOnly Property Selection As ShapeSelection Implements IShapeHost.Selection
@@ -93,7 +93,7 @@ Namespace Word
             MoveBy(s, x - s.Left, y - s.Top)
             ScaleMembers(s, 0, 0)
             s.PageNumber = PageCount
-            Shapes.List.Add(s)
+            Shapes.AddItem(s)
         End Sub
 
         Private Function ReadGraphic(data As OpenXmlElement) As Shape
@@ -108,7 +108,7 @@ Namespace Word
                 If s.Type = 20 Then
                     s.Items = New Shapes(Me)
                     For Each c In el.ChildElements.Select(Function(e) DrawingReader.ShapeElement(e)).Where(Function(e) e IsNot Nothing)
-                        s.Items.List.Add(mReader.ReadShape(c, s.Items))
+                        s.Items.AddItem(mReader.ReadShape(c, s.Items))
                     Next
                 End If
             End If
@@ -121,7 +121,7 @@ Namespace Word
             If s.Items IsNot Nothing Then
                 Dim kids = el.ChildElements.Select(Function(e) DrawingReader.ShapeElement(e)).Where(Function(e) e IsNot Nothing).ToList()
                 For i = 0 To kids.Count - 1
-                    ReadWordText(s.Items.List(i), kids(i))
+                    ReadWordText(s.Items.mItems(i), kids(i))
                 Next
                 Return
             End If
@@ -180,7 +180,7 @@ Namespace Word
         Private Shared Sub MoveBy(s As Shape, dx As Single, dy As Single)
             s.Left += dx : s.Top += dy
             If s.Items IsNot Nothing Then
-                For Each c In s.Items.List
+                For Each c In s.Items.mItems
                     MoveBy(c, dx, dy)
                 Next
             End If
@@ -193,7 +193,7 @@ Namespace Word
         Private Shared Sub ScaleMembers(s As Shape, ox As Single, oy As Single)
             If s.Items Is Nothing Then Return
             If s.Type = 20 Then ox = s.Left : oy = s.Top
-            For Each c In s.Items.List
+            For Each c In s.Items.mItems
                 ScaleMembers(c, ox, oy)
                 c.Left = (c.Left - ox) / 20 : c.Top = (c.Top - oy) / 20
             Next

@@ -19,7 +19,7 @@ Namespace Word
                 Dim ps = mDoc.PageSetup
                 Dim list As New List(Of Rectangle) From {New Rectangle(0, New Range(mDoc, mNumber, Nothing, Nothing),
                     New System.Drawing.RectangleF(ps.LeftMargin, ps.TopMargin, ps.PageWidth - ps.LeftMargin - ps.RightMargin, ps.PageHeight - ps.TopMargin - ps.BottomMargin))}
-                For Each s In mDoc.Shapes.List.Where(Function(x) x.PageNumber = mNumber)
+                For Each s In mDoc.Shapes.mItems.Where(Function(x) x.PageNumber = mNumber)
                     list.Add(New Rectangle(1, New Range(mDoc, mNumber, s, Nothing), Bounds(s)))
                 Next
                 Return list

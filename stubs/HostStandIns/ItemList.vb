@@ -1,4 +1,4 @@
-' Stand-in helper: the list behind the Visio stand-in's collections (1-based Item is declared by each collection).
+' Stand-in helper: the list behind the host stand-ins' collections (1-based Item is declared by each collection).
 Public MustInherit Class ItemList(Of T)
     Implements IEnumerable
 
