@@ -5,7 +5,6 @@ Imports Visio = Microsoft.Office.Interop.Visio
 ''' </summary>
 Friend Enum DataKinds
     _String
-    _Number
 End Enum
 
 ''' <summary>
