@@ -128,8 +128,10 @@ Public Class ExcelConversionTests
             ' Line and fill come from the theme's accent1 through the shape style.
             Assert.Equal("RGB(79,129,189)", page.Shapes(1).Cells("FillForegnd").Formula)
             Assert.Equal(2, page.Shapes(1).Cells("LineWeight").Result(Visio.VisUnitCodes.visPoints), 3)
-            ' Landscape, 80 %.
-            Assert.True(page.PageSheet.Cells("PageWidth").ResultIU > page.PageSheet.Cells("PageHeight").ResultIU)
+            ' Letter from the default printer's paper sizes, landscape, 80 %.
+            Assert.Equal(1, page.PageSheet.Cells("PaperKind").ResultIU)
+            Assert.Equal(11, page.PageSheet.Cells("PageWidth").ResultIU, 1)
+            Assert.Equal(8.5, page.PageSheet.Cells("PageHeight").ResultIU, 1)
             Assert.Equal(2, page.PageSheet.Cells("PrintPageOrientation").ResultIU)
             Assert.Equal("80%", page.PageSheet.Cells("ScaleX").Formula)
             Dim notes = page.Shapes(page.Shapes.Count).Text
@@ -206,15 +208,13 @@ Public Class ExcelConversionTests
         Using host = NewHost()
             Dim log = Convert(host, InfoForConvert.eConvertMode.ToShape)
             Dim rows = log.lvLogs.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text & ": " & i.SubItems(2).Text).ToArray()
-            Assert.Equal({"Flow: The paper size is not supported; the page keeps its size.",
-                          "5-Point Star 4: The shape map has no entry for this shape, so it is converted as a picture."}, rows)
-            Assert.Equal("Errors: 0   Warnings: 2", log.lblErrCount.Text)
-            log.lvLogs.Items(1).Selected = True
+            Assert.Equal({"5-Point Star 4: The shape map has no entry for this shape, so it is converted as a picture."}, rows)
+            Assert.Equal("Errors: 0   Warnings: 1", log.lblErrCount.Text)
+            log.lvLogs.Items(0).Selected = True
             Assert.Same(host.App.ActivePage.Shapes(4), host.App.ActiveWindow.Selection.PrimaryItem)
             SaveThrough(Sub() log.btnSave.PerformClick(), mFolder)
             Dim saved = File.ReadAllLines(Path.Combine(mFolder, "log_flow_Flow.txt"), Text.Encoding.GetEncoding(932))
-            Assert.Equal({"File: " & mFile, "Range: Flow", "", "Converted shapes: 7", "Errors: 0   Warnings: 2", "",
-                          "Warning" & vbTab & "Flow" & vbTab & "The paper size is not supported; the page keeps its size.",
+            Assert.Equal({"File: " & mFile, "Range: Flow", "", "Converted shapes: 7", "Errors: 0   Warnings: 1", "",
                           "Warning" & vbTab & "5-Point Star 4" & vbTab & "The shape map has no entry for this shape, so it is converted as a picture."}, saved)
         End Using
     End Sub

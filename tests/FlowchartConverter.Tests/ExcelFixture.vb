@@ -28,7 +28,7 @@ Public Module ExcelFixture
             Dim flow = book.AddNewPart(Of WorksheetPart)("rId1")
             Feed(flow, "<worksheet xmlns=""" & NsMain & """ xmlns:r=""" & NsR & """><sheetData/>" &
                  "<pageMargins left=""0.7"" right=""0.7"" top=""0.75"" bottom=""0.75"" header=""0.3"" footer=""0.3""/>" &
-                 "<pageSetup paperSize=""9"" scale=""80"" orientation=""landscape""/><drawing r:id=""rId1""/></worksheet>")
+                 "<pageSetup paperSize=""1"" scale=""80"" orientation=""landscape""/><drawing r:id=""rId1""/></worksheet>")
             Feed(flow.AddNewPart(Of DrawingsPart)("rId1"), Drawing())
             Feed(book.AddNewPart(Of WorksheetPart)("rId2"), "<worksheet xmlns=""" & NsMain & """><sheetData/></worksheet>")
         End Using
