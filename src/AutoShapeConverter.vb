@@ -73,8 +73,8 @@ Public Class AutoShapeConverter
             End Try
         Finally
             ' Runs even when an exception escapes, and the forced collection after it reclaims
-            ' metafile resources held by released objects.
-            editor.Dispose()
+            ' metafile resources held by released objects. editor is Nothing when creating it failed.
+            If editor IsNot Nothing Then editor.Dispose()
             editor = Nothing
             ' metafileのリソース開放漏れがはげしい
             GC.Collect()
@@ -143,14 +143,14 @@ Public Class AutoShapeConverter
                     Dim warnLog As New ConvertLog
                     warnLog.Kind = ConvertLog.LogKings.Warning
                     warnLog.Message = My.Resources.AutoShapeConverter_setVisioPage_ErrRenamePageUnderScore
-                    rangeInfo.PageSetupData.ConvertLogs.Add(warnLog)
+                    If rangeInfo.PageSetupData IsNot Nothing Then rangeInfo.PageSetupData.ConvertLogs.Add(warnLog)
                 Catch
                     pageName = renameRepeatPageName(pageNames, String.Format(My.Resources.AutoShapeConverter_setVisioPage_PageNameIndex, rangeInfo.RangeKindName, rangeInfo.Index), page.Name)
                     page.Name = pageName
                     Dim warnLog As New ConvertLog
                     warnLog.Kind = ConvertLog.LogKings.Warning
                     warnLog.Message = String.Format(My.Resources.AutoShapeConverter_setVisioPage_ErrRenamePageIndex, rangeInfo.RangeKindName)
-                    rangeInfo.PageSetupData.ConvertLogs.Add(warnLog)
+                    If rangeInfo.PageSetupData IsNot Nothing Then rangeInfo.PageSetupData.ConvertLogs.Add(warnLog)
                 End Try
             End Try
             If rangeInfo.PageSetupData IsNot Nothing Then rangeInfo.PageSetupData.ConvertToVisioPage(page)
@@ -158,7 +158,7 @@ Public Class AutoShapeConverter
             Dim errLog As New ConvertLog
             errLog.Kind = ConvertLog.LogKings._Error
             errLog.Message = My.Resources.AutoShapeConverter_setVisioPage_ErrCommon & ex.Message
-            rangeInfo.PageSetupData.ConvertLogs.Add(errLog)
+            If rangeInfo.PageSetupData IsNot Nothing Then rangeInfo.PageSetupData.ConvertLogs.Add(errLog)
         End Try
     End Sub
 

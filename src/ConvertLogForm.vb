@@ -116,8 +116,8 @@ Public Class ConvertLogForm
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        Dim dlg As New SaveFileDialog
         Try
-            Dim dlg As New SaveFileDialog
             dlg.Title = My.Resources.ConvertLogForm_btnSave_Click_DialogTitle
             dlg.Filter = My.Resources.ConvertLogForm_btnSave_Click_DialogFileFilter
             ' If building the default name throws, the file name is just left blank.
@@ -151,10 +151,11 @@ Public Class ConvertLogForm
 
                 Windows.Forms.MessageBox.Show(My.Resources.ConvertLogForm_btnSave_Click_ResultMsg, My.Resources.ConvertLogForm_btnSave_Click_MsgTitle, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
             End If
-            dlg.Dispose()
 
         Catch ex As Exception
             Windows.Forms.MessageBox.Show(ex.Message, My.Resources.ConvertLogForm_btnSave_Click_MsgTitle, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Exclamation)
+        Finally
+            dlg.Dispose()
         End Try
     End Sub
 

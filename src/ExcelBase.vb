@@ -66,6 +66,8 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
             End If
             mXlsWorkSheets = mXlsWorkbook.WorkSheets
         Catch ex As Exception
+            ' A workbook added or opened here whose sheets were not set is closed again.
+            If mXlsWorkbook IsNot Nothing AndAlso mXlsWorkSheets Is Nothing Then CloseWorkbook()
             Throw New FileEditorOpenException(String.Format(My.Resources.Resources.ExcelBase_ErrFailOpenFile, fullName))
         End Try
     End Sub

@@ -185,7 +185,7 @@ Friend Class ExcelFileEditor
         Dim objXlsShape As Object = Nothing
 
         ' Copy runs before CloseWorkbook so the shape still exists when it is put on the
-        ' clipboard. If any step throws, CloseWorkbook is skipped and only the Finally block runs.
+        ' clipboard. If any step throws, the Catch closes the added workbook and rethrows.
         Try
             ' ワークブックを追加
             AddNewWorkbook()
@@ -206,6 +206,9 @@ Friend Class ExcelFileEditor
             CloseWorkbook()
 
 
+        Catch
+            If mXlsWorkbook IsNot Nothing Then CloseWorkbook()
+            Throw
         Finally
             ' The shape, the collection and the sheet go to NAR child first, in reverse order of
             ' acquisition.
@@ -1407,10 +1410,15 @@ Finish:
                             fontData.Bold = objXlsCharacterFont.Bold
                             '色
                             If mExcelVersion = "11.0" Then
-                                ' The font's Color value is converted to Integer and used as an
-                                ' index into the array from getWorkbookColors; the entry at that
-                                ' index becomes the stored color.
-                                fontData.Color = colors(CType(objXlsCharacterFont.Color, Integer))
+                                ' The font's ColorIndex is used as an index into the array from
+                                ' getWorkbookColors; the entry at that index becomes the stored
+                                ' color. Automatic and none are no palette index, so Color is kept.
+                                Dim colorIndex As Integer = CType(objXlsCharacterFont.ColorIndex, Integer)
+                                If colorIndex > 0 AndAlso colorIndex < colors.Length Then
+                                    fontData.Color = colors(colorIndex)
+                                Else
+                                    fontData.Color = CLng(objXlsCharacterFont.Color)
+                                End If
                             Else
                                 fontData.Color = CLng(objXlsCharacterFont.Color)
                             End If
@@ -1785,9 +1793,9 @@ Finish:
 
         objXlsColors = mXlsWorkbook.Colors
 
-        ' ReDim gives an upper bound of Length - 1, and the loop fills indexes 1 through Length -
-        ' 1 from the same palette indexes.
-        ReDim colors(objXlsColors.Length - 1)
+        ' The palette is 1-based, so ReDim takes its upper bound and the loop fills indexes 1
+        ' through that bound from the same palette indexes.
+        ReDim colors(UBound(objXlsColors))
 
         For index = 1 To colors.Length - 1
             colors(index) = objXlsColors(index)

@@ -119,7 +119,12 @@ Friend MustInherit Class PowerPointBase
             mFileName = fullName
         Catch ex As Exception
             ' Every failure in the block, including the one-open check, surfaces as
-            ' FileEditorOpenException, and the original exception is not kept.
+            ' FileEditorOpenException, and the original exception is not kept. A presentation
+            ' added or opened here but not counted is closed again.
+            If mOpenFiles = 0 AndAlso mPptPresentation IsNot Nothing Then
+                mPptPresentation.Close()
+                NAR(mPptPresentation)
+            End If
             Throw New FileEditorOpenException(String.Format(My.Resources.PowerPointBase_ErrFailOpenFile, fullName))
         End Try
     End Sub

@@ -737,6 +737,7 @@ Friend Class PowerPointFileEditor
         Try
             If pptShape.HasTextFrame <> 0 Then
                 textFrame = pptShape.TextFrame
+                NAR(textFrame)
 
                 Select Case mPowerPointVersion
                     Case "12.0", "14.0", "15.0"

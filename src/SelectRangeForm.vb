@@ -205,7 +205,8 @@ Friend Class SelectRangeForm
             ranges = New String() {}
             If File.Exists(txtPath.Text) Then
                 rangeInfo = New ConvertRange(txtPath.Text, "", ConvertRange.eFileKind.Unknown)
-                ranges = getRangeNames(txtPath.Text)
+                ' Nothing, for a kind with no editor, leaves the list empty.
+                ranges = If(getRangeNames(txtPath.Text), ranges)
                 For Each range As String In ranges
                     lstSheet.Items.Add(range)
                 Next

@@ -184,6 +184,7 @@ Public Class ShapeMap
                 Dim dllFolder As String = _Shared.GetDLLPath("") & "\"
                 ' File.Copy throws if the DLL folder has no such file, and the current entries
                 ' stay as they were.
+                If Not Directory.Exists(dirName) Then Directory.CreateDirectory(dirName)
                 System.IO.File.Copy(dllFolder & mXmlFileName, fn)
                 ' FileInfo caches whether the file exists, so a fresh instance is needed to
                 ' see the copy just made.

@@ -98,7 +98,7 @@ Friend MustInherit Class WordBase
         ' 開く
         If System.IO.File.Exists(fullName) Then
             ' ファイルがある場合は開く
-            mWdDocument = mWdDocuments.Add(fullName)
+            mWdDocument = mWdDocuments.Open(fullName)
         Else
             ' ない場合は新しいファイルにコピーする
             If noFindToSave Then

@@ -249,8 +249,8 @@ Partial Class WordFileEditor
     ''' <summary>
     ''' A throwaway document is made, one shape of the requested type is drawn at the top-left
     ''' corner, and it is copied through the window selection. The copy runs before CloseDocument,
-    ''' so the clipboard still holds the shape after the document is closed. The COM references are
-    ''' released in Finally even if AddShape throws.
+    ''' so the clipboard still holds the shape after the document is closed. If a step throws, the
+    ''' Catch closes the document, and the COM references are released in Finally.
     ''' </summary>
     Public Sub CopyNewAutoShape(ByVal autoShapeType As Integer, ByVal width As Double, ByVal height As Double) Implements IFileEditor.CopyNewAutoShape
 
@@ -270,6 +270,9 @@ Partial Class WordFileEditor
 
             CloseDocument()
 
+        Catch
+            If mWdDocument IsNot Nothing Then CloseDocument()
+            Throw
         Finally
             NAR(wdRange)
             NAR(wdNewShape)
@@ -1036,7 +1039,7 @@ Partial Class WordFileEditor
                 wdRange = wdInlineShape.Range
                 ' The name comes from a resource format and the page number of the shape's range,
                 ' so it depends only on the page number.
-                data.Name = String.Format(My.Resources.WordFileEditor_ConvertAutoShapes_InlineShapeName, wdRange.Information(10)) 'wdActiveEndPageNumber = 10
+                data.Name = String.Format(My.Resources.WordFileEditor_ConvertAutoShapes_InlineShapeName, wdRange.Information(3)) 'wdActiveEndPageNumber = 3
                 ' Pictures, embedded objects, charts, diagrams, locked canvases and SmartArt
                 ' become msoPicture. Every other inline type, such as horizontal lines, becomes
                 ' msoShapeTypeMixed.
@@ -1862,8 +1865,8 @@ Partial Class WordFileEditor
 
         HSL = RGBtoHSL(RGB)
         ' CInt(True) is -1, so the Abs term is 1 for a positive value and 0 otherwise. Example: L
-        ' 0.5 with -0.25 gives 0.125; L 0.5 with 0.6 gives 0.3 + 0.4 = 0.7.
-        HSL.L = HSL.L * Math.Abs(TintAndShade) + Math.Abs(CInt(TintAndShade > 0)) * (1 - Math.Abs(TintAndShade))
+        ' 0.5 with -0.25 gives 0.375; L 0.5 with 0.6 gives 0.2 + 0.6 = 0.8; 0 keeps L.
+        HSL.L = HSL.L * (1 - Math.Abs(TintAndShade)) + Math.Abs(CInt(TintAndShade > 0)) * Math.Abs(TintAndShade)
         RetVal = HSLtoRGB(HSL)
 
         ' The Integer from HSLtoRGB is returned as a String, and the assignment in QueryThemeColor

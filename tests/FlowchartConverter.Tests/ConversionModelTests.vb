@@ -13,8 +13,8 @@ Public Class ConversionModelTests
     <InlineData("14.0", ConvertRange.eFileKind.word, "14.0", "ShapeMap12.0.xml")>
     <InlineData("14.0", ConvertRange.eFileKind.excel, "15.0", "ShapeMap15.0.xml")>
     Public Sub ShapeMapLoadsTheSeedForTheVersions(version As String, kind As ConvertRange.eFileKind, visioVersion As String, expected As String)
+        ' The folder does not exist yet, as on the first load.
         Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName()) & Path.DirectorySeparatorChar
-        Directory.CreateDirectory(folder)
         Try
             Dim map As New ShapeMap(version, kind, visioVersion)
             map.LoadFromXmlFile(folder)
@@ -43,6 +43,17 @@ Public Class ConversionModelTests
             Assert.Equal({"paper", "font", "no map"}, logs.Cast(Of ConvertLog).Select(Function(l) l.Message))
             Assert.Equal({"Flow", "Process 2", "Star 5"}, logs.Cast(Of ConvertLog).Select(Function(l) l.AutoShapeData.Name))
             Assert.Equal(1, logs.ConvertCount)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFileWithNoEditorEndsTheConversionWithTheWrappedMessage()
+        Using host As New TestHost
+            Dim logs As ConvertLogs = Nothing
+            Dim range As New ConvertRange(Path.Combine(Path.GetTempPath(), "notes.txt"), "Flow", ConvertRange.eFileKind.unknown)
+            Dim seen = TestHost.AnswerModal(Sub() logs = New Controller(host.App).Convert(range, InfoForConvert.eConvertMode.ToShape))
+            Assert.Null(logs)
+            Assert.Contains(" file could not be opened, or its page setup could not be read.", seen)
         End Using
     End Sub
 

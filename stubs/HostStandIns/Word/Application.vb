@@ -32,10 +32,17 @@ Namespace Word
             mApp = app
         End Sub
 
-        ''' <summary>A new document: blank, or holding the pages and shapes of the .docx named by Template.</summary>
-        Public Function Add(Optional Template As Object = Nothing) As Document
+        ''' <summary>A new blank document.</summary>
+        Public Function Add() As Document
             Dim doc As New Document(mApp, Me)
-            If Template IsNot Nothing Then doc.Load(CStr(Template))
+            AddItem(doc)
+            Return doc
+        End Function
+
+        ''' <summary>The document of the .docx named by FileName, with its pages and shapes.</summary>
+        Public Function Open(FileName As Object) As Document
+            Dim doc As New Document(mApp, Me)
+            doc.Load(CStr(FileName))
             AddItem(doc)
             Return doc
         End Function

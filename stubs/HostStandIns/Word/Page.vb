@@ -93,12 +93,12 @@ Namespace Word
             End Get
         End Property
 
-        ''' <summary>WdInformation of an inline shape's range: 5 left and 6 top on the page in points, 10 the page number.</summary>
+        ''' <summary>WdInformation of an inline shape's range: 3 the page number, 5 left and 6 top on the page in points.</summary>
         Public Function Information(Type As Integer) As Object
             Select Case Type
+                Case 3 : Return mPage
                 Case 5 : Return mInline.Left
                 Case 6 : Return mInline.Top
-                Case 10 : Return mPage
                 Case Else : Throw New ArgumentException("The information type is not supported.")
             End Select
         End Function
