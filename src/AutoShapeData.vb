@@ -983,21 +983,21 @@ Public Class AutoShapeData
 
 
                     shape.SetCenter(centerX, centerY)
-                    Dim width2 As Double
-                    Dim height2 As Double
-                    width2 = data.Width / 72
-                    height2 = data.Height / 72
+                    Dim newWidth As Double
+                    Dim newHeight As Double
+                    newWidth = data.Width / 72
+                    newHeight = data.Height / 72
 
 
                     If convertMode = InfoForConvert.eConvertMode.ToImage2 Then
-                        shape.Cells("Width").ResultIUForce = width2
-                        shape.Cells("Height").ResultIUForce = height2
+                        shape.Cells("Width").ResultIUForce = newWidth
+                        shape.Cells("Height").ResultIUForce = newHeight
                     Else
 
                         If isPasteSpecial(info) = True Then
                             If Not isCalloutGroup() OrElse Me.Type <> MsoShapeType.msoGroup Then
-                                shape.Cells("Width").ResultIUForce = width2
-                                shape.Cells("Height").ResultIUForce = height2
+                                shape.Cells("Width").ResultIUForce = newWidth
+                                shape.Cells("Height").ResultIUForce = newHeight
                             End If
                         Else
                             ' For example, a pasted width of 3 inches with WidthRatio 1.5 becomes
@@ -1016,16 +1016,16 @@ Public Class AutoShapeData
                     shape.SetCenter(centerX, centerY)
 
 
-                    Dim width4 As Double
-                    Dim height4 As Double
-                    width4 = data.Width / 72
-                    height4 = data.Height / 72
+                    Dim newWidth As Double
+                    Dim newHeight As Double
+                    newWidth = data.Width / 72
+                    newHeight = data.Height / 72
                     If data.Rotation = 0 OrElse data.Rotation = 180 Then
-                        shape.Cells("Width").ResultIUForce = width4
-                        shape.Cells("Height").ResultIUForce = height4
+                        shape.Cells("Width").ResultIUForce = newWidth
+                        shape.Cells("Height").ResultIUForce = newHeight
                     ElseIf data.Rotation = 90 OrElse data.Rotation = 270 Then
-                        shape.Cells("Width").ResultIUForce = height4
-                        shape.Cells("Height").ResultIUForce = width4
+                        shape.Cells("Width").ResultIUForce = newHeight
+                        shape.Cells("Height").ResultIUForce = newWidth
                     End If
 
                 ' Callouts are centred on the box that also covers their control handles, not on
@@ -1165,9 +1165,9 @@ Public Class AutoShapeData
     ''' without applying its own rotation.
     ''' </summary>
     Private Function getVertices() As List(Of PointF)
-        Dim minus As PointF
-        minus.X = CSng(Me.PinX + Me.Width * 0.5)
-        minus.Y = CSng(Me.PinY + Me.Height * 0.5)
+        Dim center As PointF
+        center.X = CSng(Me.PinX + Me.Width * 0.5)
+        center.Y = CSng(Me.PinY + Me.Height * 0.5)
 
         Dim boundVertices As List(Of PointF)
         boundVertices = New List(Of PointF)
@@ -1205,14 +1205,14 @@ Public Class AutoShapeData
                 For i = 0 To boundVertices.Count - 1
                     Dim ver As PointF
                     ver = boundVertices.Item(i)
-                    If ver.X < minus.X Then
+                    If ver.X < center.X Then
                         ver.X = CSng(ver.X - Me.LineData.Weight * 0.5)
 
                     Else
                         ver.X = CSng(ver.X + Me.LineData.Weight * 0.5)
                     End If
 
-                    If ver.Y < minus.Y Then
+                    If ver.Y < center.Y Then
                         ver.Y = CSng(ver.Y - Me.LineData.Weight * 0.5)
 
                     Else
@@ -1232,15 +1232,15 @@ Public Class AutoShapeData
                     ver = boundVertices.Item(i)
                     Dim dx As Single
                     Dim dy As Single
-                    dx = ver.X - minus.X
-                    dy = ver.Y - minus.Y
+                    dx = ver.X - center.X
+                    dy = ver.Y - center.Y
                     Dim diagonal As Double
                     diagonal = Math.Sqrt(dx ^ 2 + dy ^ 2)
                     Dim angle As Double
                     angle = Math.Atan2(dy, dx)
                     angle = angle + Me.Rotation * (Math.PI / 180)
-                    ver.X = CSng(minus.X + diagonal * Math.Cos(angle))
-                    ver.Y = CSng(minus.Y + diagonal * Math.Sin(angle))
+                    ver.X = CSng(center.X + diagonal * Math.Cos(angle))
+                    ver.Y = CSng(center.Y + diagonal * Math.Sin(angle))
                     boundVertices.Item(i) = ver
                 Next i
             End If
@@ -1752,8 +1752,8 @@ Public Class AutoShapeData
                     If appendData IsNot Nothing Then
                         Dim connectorShape As Visio.Shape
                         connectorShape = data.DroppedShape
-                        Dim beginX As Visio.Cell
-                        beginX = connectorShape.Cells("EndX")
+                        Dim endX As Visio.Cell
+                        endX = connectorShape.Cells("EndX")
                         Dim base As Visio.Shape
 
                         base = appendData.DroppedShape
@@ -1777,7 +1777,7 @@ Public Class AutoShapeData
                             relY = absY / base.Cells("Height").ResultIU
 
                         End If
-                        beginX.GlueToPos(base, relX, relY)
+                        endX.GlueToPos(base, relX, relY)
                     End If
                 End If
             End If

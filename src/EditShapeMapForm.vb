@@ -318,8 +318,8 @@ Public Class EditShapeMapForm
                 If (Me.lvStencil.SelectedIndices.Count <> 1) Then
                     Return
                 End If
-                Dim selSpnIdx As Integer = Me.lvStencil.SelectedIndices(0)
-                sInfo = Me.mStencilInfos(selSpnIdx)
+                Dim selStencilIdx As Integer = Me.lvStencil.SelectedIndices(0)
+                sInfo = Me.mStencilInfos(selStencilIdx)
             Else
                 sInfo = Me.mUserStencilInfo
             End If

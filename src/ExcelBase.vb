@@ -156,14 +156,14 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
         Dim cell1 As Object = xlsCells.Item(row1, col)
         Dim cell2 As Object = xlsCells.Item(row2, col)
         Dim xlsShapes As Object = xlsSheet.Shapes
-        Dim pos1 As Single = cell1.Left
-        Dim pos2 As Single = cell1.Top + cell1.Height * 0.5
-        Dim pos3 As Single = 6
-        ' Height is measured from pos2. Example: cell1 Top 30 and Height 15 give pos2 37.5;
+        Dim left As Single = cell1.Left
+        Dim top As Single = cell1.Top + cell1.Height * 0.5
+        Dim width As Single = 6
+        ' Height is measured from top. Example: cell1 Top 30 and Height 15 give top 37.5;
         ' cell2 Top 90 and Height 15 give 90 − 37.5 + 7.5 = 60, so the shape ends at 97.5, the
         ' middle of cell2.
-        Dim pos4 As Single = cell2.Top - pos2 + cell2.Height * 0.5
-        Dim xlsShape As Object = xlsShapes.AddShape(29, pos1, pos2, pos3, pos4)
+        Dim height As Single = cell2.Top - top + cell2.Height * 0.5
+        Dim xlsShape As Object = xlsShapes.AddShape(29, left, top, width, height)
         Dim xlsAdjustments As Object = xlsShape.Adjustments
         xlsAdjustments.Item(1) = 0
         ' The COM objects are released in reverse order of acquisition. The sheet passed in is
@@ -183,11 +183,11 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
         Dim xlsShapes As Object = xlsSheet.Shapes
         ' Joins the centre of the first cell to the centre of the second, in points measured
         ' from the sheet's top-left corner.
-        Dim pos1 As Single = cell1.Left + cell1.Width * 0.5
-        Dim pos2 As Single = cell1.Top + cell1.Height * 0.5
-        Dim pos3 As Single = cell2.Left + cell2.Width * 0.5
-        Dim pos4 As Single = cell2.Top + cell2.Height * 0.5
-        Dim xlsShape As Object = xlsShapes.AddLine(pos1, pos2, pos3, pos4)
+        Dim beginX As Single = cell1.Left + cell1.Width * 0.5
+        Dim beginY As Single = cell1.Top + cell1.Height * 0.5
+        Dim endX As Single = cell2.Left + cell2.Width * 0.5
+        Dim endY As Single = cell2.Top + cell2.Height * 0.5
+        Dim xlsShape As Object = xlsShapes.AddLine(beginX, beginY, endX, endY)
         NAR(xlsShape) : xlsShape = Nothing
         NAR(xlsShapes) : xlsShapes = Nothing
         NAR(cell2) : cell2 = Nothing
@@ -200,13 +200,13 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
         Dim cell1 As Object = xlsCells.Item(row1, col1)
         Dim cell2 As Object = xlsCells.Item(row2, col2)
         Dim xlsShapes As Object = xlsSheet.Shapes
-        Dim pos1 As Single = cell1.Left + cell1.Width * 0.5
-        Dim pos2 As Single = cell1.Top + cell1.Height * 0.5
-        Dim pos3 As Single = cell2.Left + cell2.Width * 0.5
+        Dim beginX As Single = cell1.Left + cell1.Width * 0.5
+        Dim beginY As Single = cell1.Top + cell1.Height * 0.5
+        Dim endX As Single = cell2.Left + cell2.Width * 0.5
         ' The end point sits on the top edge of the target cell rather than its centre, so the
         ' arrowhead touches the cell instead of covering its text.
-        Dim pos4 As Single = cell2.Top
-        Dim xlsShape As Object = xlsShapes.AddLine(pos1, pos2, pos3, pos4)
+        Dim endY As Single = cell2.Top
+        Dim xlsShape As Object = xlsShapes.AddLine(beginX, beginY, endX, endY)
         Dim xlsLine As Object = xlsShape.Line
         xlsLine.EndArrowheadStyle = 2
         xlsLine.EndArrowheadLength = 2

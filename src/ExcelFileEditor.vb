@@ -564,10 +564,10 @@ Friend Class ExcelFileEditor
         Dim beginPosX As Double = Double.MaxValue
         Dim beginPosY As Double = Double.MaxValue
         Dim selectedAutoShape As AutoShapeData = Nothing
-        ' firstSheetIndex is the dummy shape's position in the collection; it is -1 until the
+        ' dummyShapeIndex is the dummy shape's position in the collection; it is -1 until the
         ' search below finds it.
         Dim selectedIndex As Integer = -1
-        Dim firstSheetIndex As Integer = -1
+        Dim dummyShapeIndex As Integer = -1
         Dim convertLog As New ConvertLog
 
 
@@ -713,7 +713,7 @@ Convert:
                         ' "Name"プロパティ比較
                         If objXlsShape.Name = tmpShape.Name Then
                             ' 見つかったのでダミーシェイプの位置を記録する
-                            firstSheetIndex = cnt
+                            dummyShapeIndex = cnt
                             Exit For
                         End If
                     Finally
@@ -722,9 +722,9 @@ Convert:
                 Next
 
                 Try
-                    tmpShape = objXlsShapes(firstSheetIndex)
+                    tmpShape = objXlsShapes(dummyShapeIndex)
                     ' ダミーシェイプを選択リストに追加する
-                    selectList.Add(firstSheetIndex)
+                    selectList.Add(dummyShapeIndex)
                 Finally
                     NAR(tmpShape)
                 End Try
@@ -820,8 +820,8 @@ Convert:
                     ' The dummy's index leaves the selection and joins the delete list, so allCopy
                     ' removes it along with the shapes that failed to select. Remove(Object) drops
                     ' the first equal boxed Integer.
-                    selectList.Remove(firstSheetIndex)
-                    shapeNameList.Add(firstSheetIndex)
+                    selectList.Remove(dummyShapeIndex)
+                    shapeNameList.Add(dummyShapeIndex)
                     ' With a single selectable shape besides the dummy, that shape is converted on
                     ' its own with ToImage set only for the call. The mode is then restored to
                     ' AllCopy, so the check below returns without the convert pass.
@@ -1659,10 +1659,10 @@ Finish:
     ''' <summary>
     ''' 図形の調節可能な属性に関する取得
     ''' </summary>
-    ''' <param name="pptShape">取得対象のシェイプ(ActiveX)</param>
+    ''' <param name="xlsShape">取得対象のシェイプ(ActiveX)</param>
     ''' <returns>位置調整データ</returns>
     ''' <remarks></remarks>
-    Private Function getAdjustmentsData(ByVal pptShape As Object) As AdjustmentsData
+    Private Function getAdjustmentsData(ByVal xlsShape As Object) As AdjustmentsData
 
         ' Reads adjustment values 1 to 8 until one throws; values past the eighth are never read.
         Dim adjustData As New AdjustmentsData
@@ -1671,7 +1671,7 @@ Finish:
         Dim count As Integer
 
         Try
-            objXLSAdjesments = pptShape.Adjustments
+            objXLSAdjesments = xlsShape.Adjustments
 
             For count = 1 To 8
                 Try
@@ -1729,18 +1729,18 @@ Finish:
         Else
             ' Bug#438 Start
 
-            Dim datas As Integer = 0
+            Dim adjustCount As Integer = 0
             ' 調整値が３個取得される場合は２個として扱う(原因不明)
             If data.AdjustmentsData.Count = 3 Then
                 ' With three values only items 1 and 2 form a handle; the third is ignored.
-                datas = 2
+                adjustCount = 2
             Else
-                datas = data.AdjustmentsData.Count
+                adjustCount = data.AdjustmentsData.Count
             End If
 
             ' Bug#438 End
 
-            If datas >= 2 AndAlso datas Mod 2 = 0 Then
+            If adjustCount >= 2 AndAlso adjustCount Mod 2 = 0 Then
                 ' Callout-type shapes swap each pair. With four values the handles are (Item(2),
                 ' Item(1)) and (Item(4), Item(3)), in forward order.
                 If data.Type = AutoShapeData.MsoShapeType.msoCallout Then
@@ -1748,7 +1748,7 @@ Finish:
                     ' バージョン11と座標の持ち方が異なる
                     ' 調整ハンドルのインデックスが逆順
                     ' かつ　調整ハンドルの座標に接続点の座標が加算されない
-                    For handleIndex = 1 To datas - 1 Step 2
+                    For handleIndex = 1 To adjustCount - 1 Step 2
                         handle = New CalloutControlHandle
                         handle.X = data.AdjustmentsData.Item(handleIndex + 1)
                         handle.Y = data.AdjustmentsData.Item(handleIndex)
@@ -1759,7 +1759,7 @@ Finish:
                     ' Bug#407
                 Else
                     ' 他のシェイプは接続点と調整ハンドルの座標補正が必要
-                    For handleIndex = 1 To datas - 1 Step 2
+                    For handleIndex = 1 To adjustCount - 1 Step 2
                         ' Other shapes keep the pair order and add 0.5 to both values. For
                         ' example, adjustments 0.25 and -0.5 give X 0.75 and Y 0.
                         handle = New CalloutControlHandle

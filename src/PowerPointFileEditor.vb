@@ -45,14 +45,14 @@ Friend Class PowerPointFileEditor
     ''' <summary>
     ''' Returns the version string read at construction, which GetAppVersion passes on unchanged.
     ''' </summary>
-    Public ReadOnly Property ExcelVersion As String
+    Public ReadOnly Property PowerPointVersion As String
         Get
             Return mPowerPointVersion
         End Get
     End Property
 
     Public Function GetAppVersion() As String Implements IFileEditor.GetAppVersion
-        Return ExcelVersion
+        Return PowerPointVersion
     End Function
 
     ''' <summary>
@@ -90,21 +90,21 @@ Friend Class PowerPointFileEditor
     ''' whether or not the copy succeeded.
     ''' </summary>
     Public Sub CopyNewAutoShape(ByVal autoShapeType As Integer, ByVal width As Double, ByVal height As Double) Implements IFileEditor.CopyNewAutoShape
-        Dim objShape As Object = Nothing
+        Dim slide As Object = Nothing
         Dim shapes As Object = Nothing
         Dim newShape As Object = Nothing
         Try
             AddNewPresentaion()
             If mPptSlides.Count = 0 Then
-                objShape = mPptSlides.Add(1, 12)
+                slide = mPptSlides.Add(1, 12)
             End If
-            shapes = objShape.Shapes
+            shapes = slide.Shapes
             newShape = shapes.AddShape(autoShapeType, 0, 0, width, height)
             newShape.Copy()
         Finally
             NAR(newShape)
             NAR(shapes)
-            NAR(objShape)
+            NAR(slide)
             ClosePresentation()
         End Try
     End Sub

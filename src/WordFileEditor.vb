@@ -1293,21 +1293,21 @@ Partial Class WordFileEditor
 
     Public Sub CopyText(ByRef objShapes As Object, ByRef shape As Object, ByVal data As AutoShapeData) Implements IFileEditor.CopyText
 
-        Dim objDocument As Object = Nothing
+        Dim objShape As Object = Nothing
         Dim wdTextFrame As Object = Nothing
         Dim wdTextRange As Object = Nothing
         Try
             ' The shape is looked up by data.Name in whichever collection is passed, and its whole
             ' TextRange goes to the clipboard.
-            objDocument = objShapes.Item(data.Name)
-            wdTextFrame = objDocument.TextFrame
+            objShape = objShapes.Item(data.Name)
+            wdTextFrame = objShape.TextFrame
             wdTextRange = wdTextFrame.TextRange
             wdTextRange.Copy()
 
         Finally
             NAR(wdTextRange)
             NAR(wdTextFrame)
-            NAR(objDocument)
+            NAR(objShape)
         End Try
 
     End Sub
@@ -1330,20 +1330,20 @@ Partial Class WordFileEditor
 
     Private Function getCanvasShapes(ByVal wdShapes As Object, ByVal canvasData As AutoShapeData) As Object
         Dim wdShape As Object = Nothing
-        Dim wdGroupItems As Object = Nothing
+        Dim wdCanvasItems As Object = Nothing
         Try
             wdShape = wdShapes.Item(canvasData.Name)
             Try
                 ' A failure reading CanvasItems is swallowed and returns Nothing, which the caller
                 ' treats as "search the top-level shapes". A failure of Item for the parent's name
                 ' still propagates.
-                wdGroupItems = wdShape.CanvasItems
+                wdCanvasItems = wdShape.CanvasItems
             Catch ex As Exception
 
             End Try
         Finally
         End Try
-        Return wdGroupItems
+        Return wdCanvasItems
     End Function
 
     Public Sub CopyTextForGroup(ByVal objShapes As Object, ByVal data As AutoShapeData, ByVal parentData As AutoShapeData)
@@ -1362,11 +1362,11 @@ Partial Class WordFileEditor
         End Try
     End Sub
 
-    Private Function getGroupShapes(ByVal wdShapes As Object, ByVal canvasData As AutoShapeData) As Object
+    Private Function getGroupShapes(ByVal wdShapes As Object, ByVal groupData As AutoShapeData) As Object
         Dim wdShape As Object = Nothing
         Dim wdGroupItems As Object = Nothing
         Try
-            wdShape = wdShapes.Item(canvasData.Name)
+            wdShape = wdShapes.Item(groupData.Name)
             Try
                 ' A failure reading GroupItems is swallowed and returns Nothing, so the caller
                 ' searches the top-level shapes instead.

@@ -41,7 +41,7 @@ Public Class WordPageSetupData
 
         wdPaper10x14 = 0
 
-        wdPaper = 1
+        wdPaper11x17 = 1
 
         wdPaperA3 = 6
 
