@@ -706,12 +706,12 @@ Public Class AutoShapeData
                             Return Nothing
                         Else
                             ' info.Stencils caches open stencil documents by file name, so each is
-                            ' opened once per run. On a miss the stencil is opened with OpenEx
-                            ' flags 65 and stored.
+                            ' opened once per run. On a miss the stencil is opened hidden, as a
+                            ' copy, and stored.
                             Try
                                 document = info.Stencils(mapData.StencilFileName)
                                 If document Is Nothing Then
-                                    document = info.Page.Application.Documents.OpenEx(mapData.StencilFileName, 65)
+                                    document = info.Page.Application.Documents.OpenEx(mapData.StencilFileName, Visio.VisOpenSaveArgs.visOpenCopy + Visio.VisOpenSaveArgs.visOpenHidden)
                                     info.Stencils.Add(mapData.StencilFileName, document)
                                 End If
                             Catch ex As Exception

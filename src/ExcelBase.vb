@@ -208,9 +208,9 @@ Friend MustInherit Class ExcelBase : Implements IDisposable
         Dim endY As Single = cell2.Top
         Dim xlsShape As Object = xlsShapes.AddLine(beginX, beginY, endX, endY)
         Dim xlsLine As Object = xlsShape.Line
-        xlsLine.EndArrowheadStyle = 2
-        xlsLine.EndArrowheadLength = 2
-        xlsLine.EndArrowheadWidth = 2
+        xlsLine.EndArrowheadStyle = LineData.MsoArrowheadStyle.msoArrowheadTriangle
+        xlsLine.EndArrowheadLength = LineData.MsoArrowheadLength.msoArrowheadLengthMedium
+        xlsLine.EndArrowheadWidth = LineData.MsoArrowheadWidth.msoArrowheadWidthMedium
         NAR(xlsLine) : xlsLine = Nothing
         NAR(xlsShape) : xlsShape = Nothing
         NAR(xlsShapes) : xlsShapes = Nothing

@@ -1113,7 +1113,9 @@ Convert:
             ' msoGroup              6        グループ(中の図形を調べる)
             ' msoEmbeddedOLEObject  7        埋め込みOLEオブジェクト(バージョン12のみ対象外)
 
-            Case 8, 10, 12, 18, 21
+            Case AutoShapeData.MsoShapeType.msoFormControl, AutoShapeData.MsoShapeType.msoLinkedOLEObject, _
+                AutoShapeData.MsoShapeType.msoOLEControlObject, AutoShapeData.MsoShapeType.msoScriptAnchor, _
+                AutoShapeData.MsoShapeType.msoDiagram
 
                 ' 変換できない図形は変換対象から外す
 
@@ -1122,7 +1124,7 @@ Convert:
             ' A group is rejected as soon as any item is rejected, searched recursively through
             ' nested groups. Each item reference still goes to NAR on that early return because of
             ' the Finally.
-            Case 6
+            Case AutoShapeData.MsoShapeType.msoGroup
                 For Each groupItem As Object In xlsShape.GroupItems
                     Try
                         If Not checkConvertShape(groupItem) Then
@@ -1134,7 +1136,7 @@ Convert:
                 Next
 
             ' Type 7 is rejected only for "12.0"; for "14.0" and "15.0" it falls through to True.
-            Case 7
+            Case AutoShapeData.MsoShapeType.msoEmbeddedOLEObject
                 If mExcelVersion = "12.0" Then
                     Return False
                 End If

@@ -206,7 +206,7 @@ Friend Class PowerPointFileEditor
     Private Function addDummyRect(ByRef xlsShapes As Object, ByVal left As Double, ByVal top As Double, ByVal width As Double, ByVal height As Double) As Object
         Dim shape As Object = Nothing
         Dim lineFormat As Object = Nothing
-        shape = xlsShapes.AddShape(1, left, top, width, height)
+        shape = xlsShapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeRectangle, left, top, width, height)
         lineFormat = shape.Line
         Try
             lineFormat.Transparency = 1
@@ -348,7 +348,7 @@ Friend Class PowerPointFileEditor
             ' it, and both passes skip the marker by name.
             If info.ConvertMode = InfoForConvert.eConvertMode.AllCopy Then
                 Dim objShape As Object = Nothing
-                delShape = ptShapes.AddShape(1, 0, 0, 0, 0)
+                delShape = ptShapes.AddShape(Microsoft.Office.Core.MsoAutoShapeType.msoShapeRectangle, 0, 0, 0, 0)
                 shapeCount = shapeCount + 1
                 ' Scanning downward from the new count reaches an appended shape first;
                 ' allCopyIndex stays -1 if no name matches.
@@ -775,8 +775,8 @@ Friend Class PowerPointFileEditor
                     ' Example: anchor 2 with paragraph 5 gives 5 on "14.0", but 2 for an "11.0"
                     ' auto shape outside types 105 to 108.
                     If checkCorrectTextDistribute(pptShape) Then
-                        If hAlign = 2 Then
-                            If pptParaAlign = 5 Then
+                        If hAlign = TextData.oacHAlign.oacHAlignCenter Then
+                            If pptParaAlign = TextData.oacHAlign.oacHAlignDistributed Then
                                 getTextData.HorizontalAlignment = pptParaAlign
                             Else
                                 getTextData.HorizontalAlignment = hAlign
@@ -785,11 +785,11 @@ Friend Class PowerPointFileEditor
                             getTextData.HorizontalAlignment = pptParaAlign
                         End If
                     Else
-                        If hAlign = 2 Then
+                        If hAlign = TextData.oacHAlign.oacHAlignCenter Then
                             getTextData.HorizontalAlignment = hAlign
                         Else
-                            If pptParaAlign = 5 Then
-                                pptParaAlign = 3
+                            If pptParaAlign = TextData.oacHAlign.oacHAlignDistributed Then
+                                pptParaAlign = TextData.oacHAlign.oacHAlignLeft
                             End If
                             getTextData.HorizontalAlignment = pptParaAlign
                         End If

@@ -108,7 +108,7 @@ Public Class ShapeMap
         ' A line never consults the loaded list, so editing the XML cannot change which master
         ' a line becomes.
         If data.Type = AutoShapeData.MsoShapeType.msoLine Then
-            Return New ShapeMapItem(9, -2, My.Resources.ShapeMap_Name_Line, _
+            Return New ShapeMapItem(AutoShapeData.MsoShapeType.msoLine, -2, My.Resources.ShapeMap_Name_Line, _
                                     "CONNEC_M.VSS", My.Resources.ShapeMap_StencilName_Connector, _
                                     My.Resources.ShapeMap_ShapeName_DirectedLine1, "Directed line 1")
         End If
@@ -118,11 +118,11 @@ Public Class ShapeMap
             ' the dynamic connector.
             Select Case data.ConnectorData.Type
                 Case ConnectorData.MsoConnectorType.msoConnectorCurve
-                    Return New ShapeMapItem(1, -2, My.Resources.ShapeMap_Name_CurveConnector, _
+                    Return New ShapeMapItem(AutoShapeData.MsoShapeType.msoAutoShape, -2, My.Resources.ShapeMap_Name_CurveConnector, _
                                      "CONNEC_M.VSS", My.Resources.ShapeMap_StencilName_Connector, _
                                      My.Resources.ShapeMap_ShapeName_CurveConnect1, "Curve connect 1")
                 Case Else
-                    Return New ShapeMapItem(1, -2, My.Resources.ShapeMap_Name_DynamicConnector, _
+                    Return New ShapeMapItem(AutoShapeData.MsoShapeType.msoAutoShape, -2, My.Resources.ShapeMap_Name_DynamicConnector, _
                                      "CONNEC_M.VSS", My.Resources.ShapeMap_StencilName_Connector, _
                                      My.Resources.ShapeMap_ShapeName_DynamicConnector, "Dynamic connector")
             End Select

@@ -1,3 +1,4 @@
+Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
 
 Partial Class WordFileEditor
@@ -404,7 +405,7 @@ Partial Class WordFileEditor
 
         ' A rectangle is added at the given left, top, width and height. Its line is made fully
         ' transparent with weight 0, so no border shows once pasted.
-        xlsDummy = xlsShapes.AddShape(1, left, top, width, height) ' msoShapeRectangle
+        xlsDummy = xlsShapes.AddShape(MsoAutoShapeType.msoShapeRectangle, left, top, width, height)
         xlsLine = xlsDummy.Line
         Try
             With xlsLine
@@ -585,7 +586,7 @@ Partial Class WordFileEditor
             ' trial includes at least one other shape. It is skipped in both passes and deleted in
             ' the outer Finally.
             If info.ConvertMode = InfoForConvert.eConvertMode.AllCopy Then
-                tempShape = wdDocumentShapes.AddShape(1, 0, 0, 0, 0) ' msoShapeRectangle
+                tempShape = wdDocumentShapes.AddShape(MsoAutoShapeType.msoShapeRectangle, 0, 0, 0, 0)
                 exceptSelectList.Add(tempShape.Name)
             End If
 

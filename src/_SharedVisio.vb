@@ -27,7 +27,7 @@ Friend Module _SharedVisio
         Dim target As Visio.Shape = shape
         textAngleBeforeIsEx = False
         Do While target.Type = Visio.VisShapeTypes.visTypeGroup AndAlso target.Shapes.Count > 0 AndAlso _
-                 target.CellExists("IsTextEditTarget", 0) <> 0 AndAlso target.Cells("IsTextEditTarget").ResultIU = 0
+                 target.CellExists("IsTextEditTarget", Visio.VisExistsFlags.visExistsAnywhere) <> 0 AndAlso target.Cells("IsTextEditTarget").ResultIU = 0
             target = target.Shapes(target.Shapes.Count)
             If target.Cells("FlipY").ResultIU <> 0 Then textAngleBeforeIsEx = Not textAngleBeforeIsEx
         Loop
@@ -63,7 +63,7 @@ Friend Module _SharedVisio
     ''' The value of the shape's User cell with the name, or "" when the shape has no such cell.
     ''' </summary>
     Public Function Visio_GetUserCell(ByVal shape As Visio.Shape, ByVal name As String, ByVal kind As DataKinds) As String
-        If shape.CellExists("User." & name, 0) = 0 Then Return ""
+        If shape.CellExists("User." & name, Visio.VisExistsFlags.visExistsAnywhere) = 0 Then Return ""
         Return shape.Cells("User." & name).ResultStr(Visio.VisUnitCodes.visNoCast)
     End Function
 
@@ -72,7 +72,7 @@ Friend Module _SharedVisio
     ''' the row first when it is missing. A _String value is written as a quoted string.
     ''' </summary>
     Public Sub Visio_SetUserCell(ByVal shape As Visio.Shape, ByVal name As String, ByVal value As Object, ByVal kind As DataKinds, ByVal prompt As String)
-        If shape.CellExists("User." & name, 0) = 0 Then shape.AddNamedRow(Visio.VisSectionIndices.visSectionUser, name, 0)
+        If shape.CellExists("User." & name, Visio.VisExistsFlags.visExistsAnywhere) = 0 Then shape.AddNamedRow(Visio.VisSectionIndices.visSectionUser, name, 0)
         shape.Cells("User." & name).FormulaForceU = toFormula(value, kind)
         If prompt IsNot Nothing Then shape.Cells("User." & name & ".Prompt").FormulaForceU = toFormula(prompt, DataKinds._String)
     End Sub
@@ -88,7 +88,7 @@ Friend Module _SharedVisio
     ''' </summary>
     Public Sub SetDefaultThemeProp(ByVal shape As Visio.Shape)
         For Each cellName As String In New String() {"ThemeIndex", "ColorSchemeIndex", "EffectSchemeIndex", "ConnectorSchemeIndex", "FontSchemeIndex"}
-            If shape.CellExists(cellName, 0) <> 0 Then shape.Cells(cellName).FormulaForceU = "0"
+            If shape.CellExists(cellName, Visio.VisExistsFlags.visExistsAnywhere) <> 0 Then shape.Cells(cellName).FormulaForceU = "0"
         Next
     End Sub
 
