@@ -89,7 +89,7 @@ Public Class Connect
         mVisApplication = DirectCast(application, Visio.Application)
         'uniqueIdはコマンド取得時に使用。
         Try
-            mAddinCommand.SolutionID = "Solrivel.FlowchartConverter"
+            mAddinCommand.SolutionID = Constants.SolutionID
         Catch ex As Exception
             'Windowsのアンロード時にエラー発生するため、処理をブロック化
         End Try
@@ -131,7 +131,7 @@ Public Class Connect
 
         Dim cmd As String = addinCmd.GetValue("cmd")
 
-        If cmd = "ShowConvertLog" Then
+        If cmd = Constants.CMD.ShowConvertLog Then
             Me.mLogForm = c.ShowConvertLog
         ElseIf cmd = Constants.CMD.EditShapeMap Then
             c.EditShapeMap()

@@ -16,7 +16,7 @@ Public Class ConvertInfoShape
     ''' </summary>
     Public Sub New(ByVal page As Microsoft.Office.Interop.Visio.Page)
         For Each shp As Microsoft.Office.Interop.Visio.Shape In page.Shapes
-            If Visio_GetUserCell(shp, "ShapeKind", DataKinds._String) = "Solrivel.FlowchartConverter.ConvertInfo" Then
+            If Visio_GetUserCell(shp, Constants.UserCell.ShapeKind, DataKinds._String) = Constants.ShapeKind.ConvertInfo Then
                 Me.mShape = shp
                 Return
             End If
@@ -51,7 +51,7 @@ Public Class ConvertInfoShape
         ' Fixed 8 pt size for all notes text unless a write call passes its own charSize.
         Me.mShape.Cells("Char.Size").FormulaForceU = "8 pt"
         'iconで使用していたシェイプデータ定義を流用
-        Call Visio_SetUserCell(Me.mShape, "ShapeKind", "Solrivel.FlowchartConverter.ConvertInfo", DataKinds._String, Nothing)
+        Call Visio_SetUserCell(Me.mShape, Constants.UserCell.ShapeKind, Constants.ShapeKind.ConvertInfo, DataKinds._String, Nothing)
     End Sub
 
     Public Property Shape As Microsoft.Office.Interop.Visio.Shape
@@ -219,7 +219,7 @@ Public Class StencilInfoCollection
         If Not System.IO.Directory.Exists(stencilInfoPath) Then
             System.IO.Directory.CreateDirectory(stencilInfoPath)
         End If
-        stencilInfoPath = stencilInfoPath & "StencilInfo.xml"
+        stencilInfoPath = stencilInfoPath & Constants.File.StencilInfo
         ''XmlSerializerオブジェクトを作成
         ''オブジェクトの型を指定する
         Dim extraTypes As System.Type() = {GetType(StencilInfo)}
@@ -244,7 +244,7 @@ Public Class StencilInfoCollection
     Public Sub LoadFromXmlFile()
         ''保存先のファイル名
         ''StencilInfo.xmlが更新されている場合はそちらを利用する
-        Dim stencilInfoFile As New System.IO.FileInfo(GetLocalAppDataFolder() & "StencilInfo.xml")
+        Dim stencilInfoFile As New System.IO.FileInfo(GetLocalAppDataFolder() & Constants.File.StencilInfo)
         If stencilInfoFile.Exists Then
             ''XmlSerializerオブジェクトを作成
             ''オブジェクトの型を指定する
@@ -319,7 +319,7 @@ Public Class UserDefaults
             If Not System.IO.Directory.Exists(userDefaultPath) Then
                 System.IO.Directory.CreateDirectory(userDefaultPath)
             End If
-            userDefaultPath = userDefaultPath & "Solrivel.FlowchartConverter.prefs"
+            userDefaultPath = userDefaultPath & Constants.File.UserDefaults
             xmls = New System.Xml.Serialization.XmlSerializer(GetType(UserDefaults))
             auSw = New System.IO.StreamWriter(userDefaultPath, False)
             xmls.Serialize(auSw, Me)
@@ -342,7 +342,7 @@ Public Class UserDefaults
         Try
             ''保存先のファイル名
             Dim UserDefaultPath As String = GetLocalAppDataFolder()
-            Dim userDefaultFile As New System.IO.FileInfo(UserDefaultPath & "Solrivel.FlowchartConverter.prefs")
+            Dim userDefaultFile As New System.IO.FileInfo(UserDefaultPath & Constants.File.UserDefaults)
             If userDefaultFile.Exists Then
                 xmls = New System.Xml.Serialization.XmlSerializer(GetType(UserDefaults))
                 auStream = userDefaultFile.OpenRead()

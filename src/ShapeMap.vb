@@ -74,26 +74,26 @@ Public Class ShapeMap
     Public Sub New(ByVal version As String, fileKind As ConvertRange.eFileKind, visioVersion As String)
         Select Case version
             Case "11.0"
-                mXmlFileName = "ShapeMap11.0.xml"
+                mXmlFileName = Constants.File.ShapeMap11
             Case "12.0"
                 If fileKind = ConvertRange.eFileKind.word Then
-                    mXmlFileName = "ShapeMapW12.0.xml"
+                    mXmlFileName = Constants.File.ShapeMapW12
                 Else
-                    mXmlFileName = "ShapeMap12.0.xml"
+                    mXmlFileName = Constants.File.ShapeMap12
                 End If
             ' From here on only visioVersion counts: Visio 14.0 shares the version 12.0 file,
             ' and a visioVersion other than 14.0 or 15.0 leaves the file name unset.
             Case "14.0"
                 If visioVersion = "14.0" Then
-                    mXmlFileName = "ShapeMap12.0.xml"
+                    mXmlFileName = Constants.File.ShapeMap12
                 ElseIf visioVersion = "15.0" Then
-                    mXmlFileName = "ShapeMap15.0.xml"
+                    mXmlFileName = Constants.File.ShapeMap15
                 End If
             Case Else
                 If visioVersion = "14.0" Then
-                    mXmlFileName = "ShapeMap12.0.xml"
+                    mXmlFileName = Constants.File.ShapeMap12
                 ElseIf visioVersion = "15.0" Then
-                    mXmlFileName = "ShapeMap15.0.xml"
+                    mXmlFileName = Constants.File.ShapeMap15
                 End If
         End Select
     End Sub
