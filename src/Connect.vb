@@ -235,8 +235,7 @@ Public Class Connect
         btn1.OnControlAction = AddressOf Me.RibbonAction_Convert
         ' The supertip is the message, a blank line, and then " Version " followed by the text of
         ' GetVersionInfo.
-        Dim txtTooltip5 As String = My.Resources.Convert_Supertip_Msg & vbCrLf & vbCrLf & " Version " & GetVersionInfo()
-        btn1.Supertip = txtTooltip5
+        btn1.Supertip = My.Resources.Convert_Supertip_Msg & vbCrLf & vbCrLf & " Version " & GetVersionInfo()
 
 
         Return GetResourceText("FlowchartConverter.Ribbon1.xml")

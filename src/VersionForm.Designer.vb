@@ -14,7 +14,7 @@ Partial Class VersionForm
 
     Private components As System.ComponentModel.IContainer
 
-    ' Written by hand with fixed English text; the form has no resource file.
+    ' Fixed English text; the form has no resource file.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.picIcon = New System.Windows.Forms.PictureBox()
